@@ -11,7 +11,7 @@ Public Class FullScreen
     End Sub
 
     Private Sub FullScreen_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles Me.KeyDown
-        If e.Key = Key.Escape Then
+        If e.Key = Windows.Input.Key.Escape Then
             Me.Close()
         End If
     End Sub

@@ -342,7 +342,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub lstImages_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles lstImages.KeyDown
-        If e.Key = Key.Delete Then
+        If e.Key = Input.Key.Delete Then
             RemoveSelectedImage()
         End If
     End Sub

@@ -64,7 +64,7 @@ Partial Public Class MainWindow
     Private Sub Copyright_KeyDown(ByVal sender As System.Object, ByVal e As KeyEventArgs)
         ' Key.Return and Key.Enter are the same enum value, so this test matches the
         ' Filter_KeyDown test.
-        If e.Key = Key.Return Then
+        If e.Key = Input.Key.Return Then
             FilterWindow.Instance.ShowDialog()
         End If
     End Sub
@@ -72,7 +72,7 @@ Partial Public Class MainWindow
     Private Sub Window_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs)
         ' Modifiers must equal Control exactly, so Ctrl+Shift+S or Ctrl+Alt+S does not trigger
         ' this.
-        If e.Key = Key.S And Keyboard.Modifiers = ModifierKeys.Control Then
+        If e.Key = Input.Key.S And Keyboard.Modifiers = ModifierKeys.Control Then
             ' Both arguments are Nothing, so Button3_Click must not read sender or e.
             Button3_Click(Nothing, Nothing)
         End If

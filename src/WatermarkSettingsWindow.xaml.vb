@@ -35,4 +35,11 @@ Partial Public Class WatermarkSettingsWindow : Inherits Window
 
 #End Region
 
+    Public Shared Instance As New WatermarkSettingsWindow
+    Public WMark As Watermark
+
+    Public Sub LoadEXIFTags()
+        ' GAP: The text and image watermark settings window
+    End Sub
+
 End Class

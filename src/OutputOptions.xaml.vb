@@ -1,0 +1,3 @@
+Public Class OutputOptions
+    ' GAP: Start watermarking: output options, rendering and saving every checked image
+End Class
