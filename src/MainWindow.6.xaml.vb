@@ -6,11 +6,11 @@ Imports System.Windows.Media.Effects
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Private Sub AddEffects(ByVal Effects As PhotoEffects, ByVal Refresh As Boolean)
+    Friend Sub AddEffects(ByVal Effects As PhotoEffects, ByVal Refresh As Boolean)
         ' GAP: The shape, QR code, borders and shadow, filter and copyright windows
     End Sub
 
-    Private Sub addFilter(ByVal Refresh As Boolean)
+    Friend Sub addFilter(ByVal Refresh As Boolean)
         ' GAP: The shape, QR code, borders and shadow, filter and copyright windows
     End Sub
 
@@ -31,10 +31,6 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub Copyright_UnChecked(sender As Object, e As RoutedEventArgs)
-        ' GAP: The shape, QR code, borders and shadow, filter and copyright windows
-    End Sub
-
-    Private Sub mniAddQRCode_Click(sender As Object, e As RoutedEventArgs) Handles mniAddQRCode.Click, mniAddQRCode2.Click
         ' GAP: The shape, QR code, borders and shadow, filter and copyright windows
     End Sub
 

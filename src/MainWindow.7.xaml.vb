@@ -26,7 +26,7 @@ Partial Public Class MainWindow
         ' GAP: Main window: adding images, the image list and the preview
     End Sub
 
-    Private Sub MakeFilterImage()
+    Friend Sub MakeFilterImage()
         ' GAP: Main window: adding images, the image list and the preview
     End Sub
 

@@ -5,7 +5,7 @@ Imports System.Windows.Input
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Private Sub AddWaterMarkItem(ByVal WMark As Watermark, ByVal IsNew As Boolean)
+    Friend Sub AddWaterMarkItem(ByVal WMark As Watermark, ByVal IsNew As Boolean)
         ' GAP: Watermarks on the preview and the watermark list
     End Sub
 
@@ -13,7 +13,7 @@ Partial Public Class MainWindow
         ' GAP: Watermarks on the preview and the watermark list
     End Function
 
-    Private Sub RefreshWatermarks()
+    Friend Sub RefreshWatermarks()
         ' GAP: Watermarks on the preview and the watermark list
     End Sub
 
