@@ -178,7 +178,7 @@ Partial Public Class MainWindow
 
 #Region "Tab Control"
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button1.Click
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button1.Click, MenuItem3.Click
         Try
 
 
