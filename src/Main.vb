@@ -164,12 +164,71 @@ Module Main
         Return Result.ToString
     End Function
 
+    ''' <summary>
+    ''' The per-user settings folder (the same as MainWindow.SettingsDir), created when missing.
+    ''' </summary>
+    Private Function UserSettingsDir() As String
+        Dim SettingsPath As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\uMark\Settings\"
+        Directory.CreateDirectory(SettingsPath)
+        Return SettingsPath
+    End Function
+
+    ''' <summary>
+    ''' Moves the .ucs files that an earlier version kept in the program's Settings folder into the
+    ''' per-user settings folder. Files already there are skipped. A source that can't be deleted
+    ''' (a program folder without write access) stays behind as a copy.
+    ''' </summary>
     Public Sub MoveSettings()
-        ' GAP: Watermark settings files: save, add saved, export, import, older version
+        Try
+            Dim OldDir As String = AppDomain.CurrentDomain.BaseDirectory & "Settings\"
+            If Not Directory.Exists(OldDir) Then Exit Sub
+            Dim OldFiles As String() = Directory.GetFiles(OldDir, "*.ucs")
+            If OldFiles.Length = 0 Then Exit Sub
+            Dim NewDir As String = UserSettingsDir()
+            For Each OldFile As String In OldFiles
+                Dim NewFile As String = NewDir & Path.GetFileName(OldFile)
+                If Not File.Exists(NewFile) Then
+                    File.Copy(OldFile, NewFile)
+                    Try
+                        File.Delete(OldFile)
+                    Catch
+                    End Try
+                End If
+            Next
+        Catch ex As Exception
+            LogError(ex)
+        End Try
     End Sub
 
+    ''' <summary>
+    ''' Offers the older version's settings folder and copies its .ucs files into the per-user
+    ''' settings folder; LoadSetting reads their old layout.
+    ''' </summary>
     Public Sub ImportOldSettings()
-        ' GAP: Watermark settings files: save, add saved, export, import, older version
+        Try
+            Dim ImportWindow As New ImportSettings
+            ImportWindow.ImportType = 0
+            ImportWindow.txtDirectory.Text = GetRegValue(Registry.CurrentUser, "Software\Landaren\uMark Pro", "InstallPath") & "\Settings"
+            If ImportWindow.ShowDialog() = True Then CopySettingsFiles(ImportWindow.txtDirectory.Text, UserSettingsDir(), "563")
+        Catch ex As Exception
+            LogError(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Copies every .ucs file of FromDir into ToDir, replacing files of the same name, and says how
+    ''' many (DonePhrase followed by the count), or that a folder does not exist.
+    ''' </summary>
+    Friend Sub CopySettingsFiles(ByVal FromDir As String, ByVal ToDir As String, ByVal DonePhrase As String)
+        If Not Directory.Exists(FromDir) Or Not Directory.Exists(ToDir) Then
+            MsgBox(General.Phrases("564") & " " & If(Directory.Exists(FromDir), ToDir, FromDir), MsgBoxStyle.Exclamation)
+            Exit Sub
+        End If
+        Dim SettingFiles As String() = Directory.GetFiles(FromDir, "*.ucs")
+        For Each SettingFile As String In SettingFiles
+            File.Copy(SettingFile, Path.Combine(ToDir, Path.GetFileName(SettingFile)), True)
+        Next
+        MsgBox(General.Phrases(DonePhrase) & " " & SettingFiles.Length, MsgBoxStyle.Information)
     End Sub
 
 End Module
