@@ -55,9 +55,10 @@ Partial Public Class MainWindow
                         Ext = ".jpg"
                     End If
 
+                    ' The image at its own pixel size with its borders and shadow room, as CanvasPreview lays it out.
+                    CanvasOuter.UpdateLayout()
                     Dim Rendered As BitmapSource = getImageFromControl(CanvasOuter, Ext, OutputFormat.Quality, If(WithCopyright, "", FileName),
-                        ImageActualWidth + PhotoEffect.LeftBorderThickness + PhotoEffect.RightBorderThickness,
-                        ImageActualHeight + PhotoEffect.TopBorderThickness + PhotoEffect.BottomBorderThickness)
+                        CInt(CanvasPreview.ActualWidth), CInt(CanvasPreview.ActualHeight))
                     If WithCopyright Then SaveWithCopyright(Rendered, Ext, FileName)
                     If OutputFormat.Extension = ".pdf" Then AddPdfPage(FileName, OutDir)
 
