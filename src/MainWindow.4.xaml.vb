@@ -381,7 +381,7 @@ Partial Public Class MainWindow
         RemoveAllWateMarks()
     End Sub
 
-    Private Sub mniRemoveSelectedWaterMark_Click(sender As Object, e As RoutedEventArgs) Handles mniRemoveSelectedWaterMark.Click
+    Private Sub mniRemoveSelectedWaterMark_Click(sender As Object, e As RoutedEventArgs) Handles mniRemoveSelectedWaterMark.Click, MenuItem6.Click
         RemoveSelectedWatermark()
     End Sub
 
