@@ -69,8 +69,9 @@ Partial Public Class MainWindow
             If imgPreview.Source Is Nothing Or ImageActualWidth <= 0 Or ImageActualHeight <= 0 Then Exit Sub
             ' A fixed size keeps labels that reach past the picture from growing the canvas.
             Dim Border As Thickness = ImageBorder.BorderThickness
-            CanvasPreview.Width = ImageActualWidth + Border.Left + Border.Right
-            CanvasPreview.Height = ImageActualHeight + Border.Top + Border.Bottom
+            Dim Room As Thickness = ImageBorder.Margin
+            CanvasPreview.Width = ImageActualWidth + Border.Left + Border.Right + Room.Left + Room.Right
+            CanvasPreview.Height = ImageActualHeight + Border.Top + Border.Bottom + Room.Top + Room.Bottom
             Dim Area As Thickness = WatermarkArea()
             Dim LongerSide As Double = Math.Max(ImageActualWidth, ImageActualHeight)
             For Each objChild As UIElement In CanvasPreview.Children
@@ -110,12 +111,14 @@ Partial Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' The margins of the watermark area inside CanvasPreview: none when the watermarks may cover
-    ''' the borders, else the border thickness.
+    ''' The margins of the watermark area inside CanvasPreview: the shadow's room around the borders,
+    ''' and the border thickness too unless the watermarks may cover the borders.
     ''' </summary>
     Private Function WatermarkArea() As Thickness
-        If PhotoEffect.ApplyWatermarkOnBorder Then Return New Thickness(0)
-        Return ImageBorder.BorderThickness
+        Dim Room As Thickness = ImageBorder.Margin
+        If PhotoEffect.ApplyWatermarkOnBorder Then Return Room
+        Dim Border As Thickness = ImageBorder.BorderThickness
+        Return New Thickness(Room.Left + Border.Left, Room.Top + Border.Top, Room.Right + Border.Right, Room.Bottom + Border.Bottom)
     End Function
 
     ''' <summary>
@@ -451,6 +454,7 @@ Partial Public Class MainWindow
             AddEffects(PhotoEffect, True)
         Else
             CopyrightData = Nothing
+            SaveCopyrightData()
         End If
     End Sub
 
