@@ -93,7 +93,6 @@ Module Main
         FirstRun = String.IsNullOrEmpty(GetRegValue(Registry.CurrentUser, RegistryKeyPath, "FirstRun"))
         If FirstRun Then
             SetRegValue(Registry.CurrentUser, RegistryKeyPath, "FirstRun", "0")
-            SetRegValue(Registry.CurrentUser, RegistryKeyPath, "Tips", "1")
         End If
     End Sub
 
