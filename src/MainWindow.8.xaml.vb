@@ -150,7 +150,7 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' The drawing of one watermark at its size in image pixels, or Nothing when there is nothing to
     ''' draw. Text size: FontSize percent of the image's longer side when IsRelative, else points.
-    ''' Image size: ResizeWidth when ResizeByWidth, else ResizeHeight (pixels, or percent of the
+    ''' Image size (when ResizeImage): ResizeWidth when ResizeByWidth, else ResizeHeight (pixels, or percent of the
     ''' image's width / height by ResizeFormat), the other side by the ratio when AspectRatio; 0 is
     ''' the natural size. QR code: a square of ResizeWidth, read the same way.
     ''' </summary>
@@ -188,8 +188,8 @@ Partial Public Class MainWindow
                     Stream.Position = 0
                     Source = BitmapFrame.Create(Stream, BitmapCreateOptions.None, BitmapCacheOption.OnLoad)
                 End Using
-                Dim W As Double = ResizeLength(WMark.ResizeWidth, WMark.ResizeFormat, ImageActualWidth)
-                Dim H As Double = ResizeLength(WMark.ResizeHeight, WMark.ResizeFormat, ImageActualHeight)
+                Dim W As Double = If(WMark.ResizeImage, ResizeLength(WMark.ResizeWidth, WMark.ResizeFormat, ImageActualWidth), 0)
+                Dim H As Double = If(WMark.ResizeImage, ResizeLength(WMark.ResizeHeight, WMark.ResizeFormat, ImageActualHeight), 0)
                 If WMark.ResizeByWidth Then
                     If W <= 0 Then W = Source.PixelWidth
                     If WMark.AspectRatio Or H <= 0 Then H = W * Source.PixelHeight / Source.PixelWidth
