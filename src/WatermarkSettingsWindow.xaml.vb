@@ -215,13 +215,7 @@ Partial Public Class WatermarkSettingsWindow : Inherits Window
     ''' </summary>
     Private Sub btnColor_Click(sender As Object, e As RoutedEventArgs) Handles btnTextColor.Click, btnShadowColor.Click, btnOutlineColor.Click, btnTransparentColor.Click
         Try
-            Dim btn As System.Windows.Controls.Button = CType(sender, System.Windows.Controls.Button)
-            Dim c As System.Windows.Media.Color = CType(btn.Background, SolidColorBrush).Color
-            Dim dlg As New ColorDialog With {.Color = System.Drawing.Color.FromArgb(c.R, c.G, c.B), .FullOpen = True}
-            If dlg.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-                btn.Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(dlg.Color.R, dlg.Color.G, dlg.Color.B))
-                ApplyValues()
-            End If
+            If ShapeSettings.PickColor(CType(sender, System.Windows.Controls.Button)) Then ApplyValues()
         Catch ex As Exception
             LogError(ex)
         End Try
