@@ -29,7 +29,7 @@ Public Class FilterWindow
     End Sub
 
     ''' <summary>
-    ''' Filter_KeyDown and Copyright_KeyDown may show the window without an Owner; the main window is then
+    ''' Filter_KeyDown may show the window without an Owner; the main window is then
     ''' Application.Current.MainWindow.
     ''' </summary>
     Private Sub btnOK_Click(sender As Object, e As RoutedEventArgs) Handles btnOK.Click, lstFilters.MouseDoubleClick

@@ -764,6 +764,19 @@ Module General
     End Function
 
     ''' <summary>
+    ''' GetEXIFValue with a coded value put into words by GetExifValueFromCode, as the tag list shows
+    ''' it and a watermark prints it. A value that can't be decoded stays as GetEXIFValue gives it.
+    ''' </summary>
+    Public Function GetDecodedEXIFValue(ByVal ExifTagID As String, ByVal ImageName As String, Optional ByVal DateFormat As String = "") As String
+        Dim Value As String = GetEXIFValue(ExifTagID, ImageName, DateFormat)
+        Try
+            Return GetExifValueFromCode(CInt(ExifTagID), Value)
+        Catch ex As Exception
+            Return Value
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Turns a raw numeric EXIF value into readable text, using the tag name from ExifTags.
     ''' InitializeExifTags must have run first. An ID missing from the table makes Item throw
     ''' KeyNotFoundException, and there is no Try, so the exception reaches the caller. Blank input
@@ -857,9 +870,9 @@ Module General
                     Case Else
                         deCodedValue = "reserved"
                 End Select
-            Case "ApertureValue"
-                Dim ApertureValueCode As Integer = ExifCode
-                Select Case ApertureValueCode
+            Case "ExposureProgram"
+                Dim ExposureProgramCode As Integer = ExifCode
+                Select Case ExposureProgramCode
                     Case 0
                         deCodedValue = "Not defined"
                     Case 1

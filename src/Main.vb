@@ -80,6 +80,7 @@ Module Main
             If New Landaren.LicenseService().Validate(StoredName, StoredKey) Then
                 Mode = "Pro"
                 IsRegistered = True
+                IsActivated = True
                 ClientName = StoredName
             End If
         Catch

@@ -15,6 +15,8 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub Button3_Click(sender As Object, e As RoutedEventArgs) Handles Button3.Click, mnuStartWatermarking.Click
         Try
+            ' Ctrl+S and the menu item reach here while Start is off (no image, or a run going on).
+            If Not Button3.IsEnabled Then Exit Sub
             OutputFormat.Owner = Me
             OutputFormat.ShowDialog()
             If Not OutputFormat.Accepted Then Exit Sub

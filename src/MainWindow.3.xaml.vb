@@ -29,9 +29,9 @@ Partial Public Class MainWindow
         For n As Integer = 0 To lvWatermarks.Items.Count - 1
             Dim item As System.Windows.Controls.ListViewItem = lvWatermarks.Items(n)
             If item.Tag IsNot Nothing Then
-                ' Filter entries share the list with watermarks. They are skipped here so the cast
-                ' below only sees Watermark tags.
-                If Not item.Tag.GetType Is GetType(Filter) Then
+                ' Filter, border and copyright rows share the list with watermarks. They are skipped
+                ' here so the cast below only sees Watermark tags.
+                If TypeOf item.Tag Is Watermark Then
                     If CType(item.Tag, Watermark).SettingName = Setting Then
                         RemoveList.Add(item)
                         ' The preview label must go as well, or the canvas would keep showing a

@@ -555,6 +555,7 @@ Partial Public Class MainWindow
             OriginalLabelMousePos = e.GetPosition(objLabel)
             DragLabel = objLabel
             DragInProgress = True
+            MoveFlag = False
             Mouse.Capture(objLabel)
         End If
     End Sub

@@ -65,7 +65,7 @@ Partial Public Class MainWindow
         ' Key.Return and Key.Enter are the same enum value, so this test matches the
         ' Filter_KeyDown test.
         If e.Key = Input.Key.Return Then
-            FilterWindow.Instance.ShowDialog()
+            OpenCopyrightMetadata()
         End If
     End Sub
 

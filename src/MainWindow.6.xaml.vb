@@ -48,7 +48,7 @@ Partial Public Class MainWindow
             ElseIf Row Is Nothing Then
                 Row = NewListRow("border", Phrases("521"), E)
                 AddHandler Row.MouseDoubleClick, AddressOf mniAddBorder_Click
-                lvWatermarks.Items.Add(Row)
+                lvWatermarks.Items.Insert(0, Row)
             Else
                 Row.Tag = E
             End If
@@ -67,11 +67,11 @@ Partial Public Class MainWindow
         Dim Colors() As Media.Color = {E.TopBorderColor, E.RightBorderColor, E.BottomBorderColor, E.LeftBorderColor}
         If E.SameBorder Or Colors.All(Function(C) C = Colors(0)) Then Return New Media.SolidColorBrush(E.RightBorderColor)
         Dim W As Double = 2, H As Double = 2, X1 As Double = 1, Y1 As Double = 1, X2 As Double = 1, Y2 As Double = 1
-        If imgPreview.ActualWidth > 0 And imgPreview.ActualHeight > 0 Then
+        If ImageActualWidth > 0 And ImageActualHeight > 0 Then
             X1 = E.LeftBorderThickness
             Y1 = E.TopBorderThickness
-            W = X1 + imgPreview.ActualWidth + E.RightBorderThickness
-            H = Y1 + imgPreview.ActualHeight + E.BottomBorderThickness
+            W = X1 + ImageActualWidth + E.RightBorderThickness
+            H = Y1 + ImageActualHeight + E.BottomBorderThickness
             X2 = W - E.RightBorderThickness
             Y2 = H - E.BottomBorderThickness
         End If

@@ -193,21 +193,13 @@ Partial Public Class MainWindow
 
     ''' <summary>
     ''' Renders Control at Width x Height pixels (96 dpi) and, when FileName isn't "", saves it with
-    ''' the encoder of Extension (JPEG at Quality). The control is drawn from its own layout box,
-    ''' so the zoom of Viewbox1 and the control's place in its parent don't matter: a control at
-    ''' its natural size renders at one pixel per unit.
+    ''' the encoder of Extension (JPEG at Quality). The control itself is rendered, at one pixel per
+    ''' unit: it must sit at 0,0 in its parent, and the zoom of Viewbox1 lies outside it.
     ''' </summary>
     Private Function getImageFromControl(ByVal Control As FrameworkElement, ByVal Extension As String, ByVal Quality As Integer, ByVal FileName As String, ByVal Width As Integer, ByVal Height As Integer) As BitmapSource
         Control.UpdateLayout()
-        Dim ControlBrush As New VisualBrush(Control)
-        ControlBrush.ViewboxUnits = BrushMappingMode.Absolute
-        ControlBrush.Viewbox = New Rect(0, 0, Control.ActualWidth, Control.ActualHeight)
-        Dim dv As New DrawingVisual
-        Using dc As DrawingContext = dv.RenderOpen()
-            dc.DrawRectangle(ControlBrush, Nothing, New Rect(0, 0, Width, Height))
-        End Using
         Dim rtb As New RenderTargetBitmap(Width, Height, 96, 96, PixelFormats.Pbgra32)
-        rtb.Render(dv)
+        rtb.Render(Control)
 
         If FileName <> "" Then
             Dim Encoder As BitmapEncoder

@@ -247,11 +247,11 @@ Partial Public Class MainWindow
     End Function
 
     ''' <summary>
-    ''' A length in pixels from a resize field. A percentage up to 1 is a fraction (the QR code's
-    ''' default 0.2 is 20%), above 1 it is percent.
+    ''' A length in pixels from a resize field. A percentage is kept as a fraction (the QR code's
+    ''' default 0.2 is 20%, 1.5 is 150%).
     ''' </summary>
     Private Function ResizeLength(ByVal Value As Double, ByVal Format As ResizeType, ByVal Full As Double) As Double
-        If Format = ResizeType.Precentage Then Return If(Value <= 1, Value, Value / 100) * Full
+        If Format = ResizeType.Precentage Then Return Value * Full
         Return Value
     End Function
 
@@ -278,7 +278,7 @@ Partial Public Class MainWindow
         Return Regex.Replace(If(Text, ""), "\[(EXIF|IPTC):([^\]|]*)(?:\|([^\]]*))?\]",
             Function(m As Match) As String
                 Try
-                    If m.Groups(1).Value = "EXIF" Then Return General.GetEXIFValue(m.Groups(2).Value, ImagePath, m.Groups(3).Value)
+                    If m.Groups(1).Value = "EXIF" Then Return General.GetDecodedEXIFValue(m.Groups(2).Value, ImagePath, m.Groups(3).Value)
                     Return General.GetIPTCValue(m.Groups(2).Value, ImagePath, m.Groups(3).Value)
                 Catch
                     Return ""
@@ -308,7 +308,9 @@ Partial Public Class MainWindow
                 Exit Sub
             End If
             Dim Moved As Vector = e.GetPosition(Me) - DragLabel.TranslatePoint(OriginalLabelMousePos, Me)
-            If Math.Abs(Moved.X) < 1 And Math.Abs(Moved.Y) < 1 Then Exit Sub
+            ' A click's jitter doesn't move it: moving starts past the system's drag distance.
+            If Not MoveFlag And Math.Abs(Moved.X) < SystemParameters.MinimumHorizontalDragDistance And Math.Abs(Moved.Y) < SystemParameters.MinimumVerticalDragDistance Then Exit Sub
+            MoveFlag = True
             Dim WMark As Watermark = CType(DragLabel.Tag, Watermark)
             Dim Area As Thickness = WatermarkArea()
             Dim Pos As Point = e.GetPosition(CanvasPreview)
@@ -350,7 +352,7 @@ Partial Public Class MainWindow
     Private Sub lvWatermarks_KeyDown(sender As Object, e As KeyEventArgs) Handles lvWatermarks.KeyDown
         Try
             If e.Key = Input.Key.Enter Then
-                EditSelectedWatermark(New MouseButtonEventArgs(Mouse.PrimaryDevice, Environment.TickCount, MouseButton.Left))
+                EditSelectedWatermark(New MouseButtonEventArgs(Mouse.PrimaryDevice, Environment.TickCount, MouseButton.Left) With {.RoutedEvent = Control.MouseDoubleClickEvent})
             ElseIf e.Key = Input.Key.Delete Then
                 RemoveSelectedWatermark()
             End If

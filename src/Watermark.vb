@@ -38,7 +38,7 @@ Public Class Watermark
         Me.ProportionalResize = 2
 
         ' The kind-specific defaults run after the common ones on purpose, so they can override
-        ' them. A QR code gets a white ShadowColor instead of the black set above.
+        ' them. A QR code is drawn black (TextColor) on white (ShadowColor), the other way round.
         If t = WatermarkType.Shape Then
             Me.Width = 200
             Me.Height = 200
@@ -59,6 +59,7 @@ Public Class Watermark
             Me.ResizeByWidth = True
             Me.ResizeFormat = ResizeType.Precentage
             Me.Text = ""
+            Me.TextColor = Colors.Black
             Me.ShadowColor = Colors.White
         End If
     End Sub

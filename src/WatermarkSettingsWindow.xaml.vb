@@ -121,7 +121,7 @@ Partial Public Class WatermarkSettingsWindow : Inherits Window
     Private Sub WriteValues()
         With WMark
             .Text = txtText.Text
-            .FontFamily = cmbFont.Text
+            .FontFamily = CStr(If(cmbFont.SelectedItem, cmbFont.Text))
             .FontSize = CInt(Val(txtFontSize.Text))
             .IsRelative = chkRelative.IsChecked
             .FontBold = chkBold.IsChecked
@@ -281,9 +281,9 @@ Partial Public Class WatermarkSettingsWindow : Inherits Window
     End Sub
 
     ''' <summary>
-    ''' Lists the EXIF tags captured in AllMetadataItems (the main IFD and the EXIF sub-IFD, the ones
-    ''' GetEXIFValue reads) and the IPTC fields of PreviewImage: Content "Name: value", Tag the token
-    ''' ([EXIF:id] or [IPTC:name]) that RefreshWatermarks replaces per image.
+    ''' Lists the EXIF tags captured in AllMetadataItems that GetEXIFValue reads (main IFD below 1000, EXIF
+    ''' sub-IFD from 1000 on) and the IPTC fields of PreviewImage: Content "Name: value" with the value that
+    ''' the watermark prints, Tag the token ([EXIF:id] or [IPTC:name]) that RefreshWatermarks replaces per image.
     ''' </summary>
     Friend Sub FillExifTagList(ByVal Target As System.Windows.Controls.ItemsControl)
         Target.Items.Clear()
@@ -294,24 +294,8 @@ Partial Public Class WatermarkSettingsWindow : Inherits Window
                 If Not m.Success OrElse item.value Is Nothing OrElse TypeOf item.value Is System.Windows.Media.Imaging.BitmapMetadata _
                     OrElse TypeOf item.value Is System.Windows.Media.Imaging.BitmapMetadataBlob Then Continue For
                 Dim id As Integer = CInt(m.Groups(2).Value)
-                If Not ExifTags.ContainsKey(id) Then Continue For
-                Dim Raw As String = item.value.ToString
-                If TypeOf item.value Is ULong OrElse TypeOf item.value Is Long Then
-                    ' A rational: numerator in the low four bytes, denominator in the high four.
-                    Dim b() As Byte = If(TypeOf item.value Is ULong, BitConverter.GetBytes(CULng(item.value)), BitConverter.GetBytes(CLng(item.value)))
-                    Dim num As Double = If(TypeOf item.value Is ULong, BitConverter.ToUInt32(b, 0), BitConverter.ToInt32(b, 0))
-                    Dim den As Double = If(TypeOf item.value Is ULong, BitConverter.ToUInt32(b, 4), BitConverter.ToInt32(b, 4))
-                    Raw = If(den = 0, "0", (num / den).ToString("0.0####"))
-                ElseIf IsArray(item.value) Then
-                    Raw = String.Join(" ", CType(item.value, Array).Cast(Of Object))
-                End If
-                Dim Value As String
-                Try
-                    Value = GetExifValueFromCode(id, Raw)
-                Catch ex As Exception
-                    Value = Raw
-                End Try
-                Target.Items.Add(New ListBoxItem With {.Content = ExifTags(id) & ": " & Value, .Tag = "[EXIF:" & id & "]"})
+                If Not ExifTags.ContainsKey(id) OrElse m.Groups(1).Success <> (id >= 1000) Then Continue For
+                Target.Items.Add(New ListBoxItem With {.Content = ExifTags(id) & ": " & GetDecodedEXIFValue(CStr(id), PreviewImage), .Tag = "[EXIF:" & id & "]"})
             Next
         End If
         For Each Name As String In {"By-line", "Copyright Notice", "Caption", "Headline", "Keywords", "City", "Country/Primary Location Name", "Date Created"}

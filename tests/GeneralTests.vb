@@ -12,6 +12,9 @@ Public Class GeneralTests
         Assert.Equal("Daylight", General.GetExifValueFromCode(&H9208, "1"))
         Assert.Equal("Flash fired, compulsory flash mode", General.GetExifValueFromCode(&H9209, "9"))
         Assert.Equal("reserved", General.GetExifValueFromCode(&H9209, "2"))
+        ' ExposureProgram has the program table; ApertureValue is a number and stays as it is.
+        Assert.Equal("Aperture priority", General.GetExifValueFromCode(&H8822, "3"))
+        Assert.Equal("2.8", General.GetExifValueFromCode(&H9202, "2.8"))
     End Sub
 
     <Fact>

@@ -14,6 +14,7 @@ Public Class MainTests
             Main.CheckLicense()
             Assert.Equal("Free", Main.Mode)
             Assert.False(Main.IsRegistered)
+            Assert.False(Main.IsActivated)
         Finally
             Main.DeleteRegValue(Registry.CurrentUser, KeyPath, "ClientName")
             Main.DeleteRegValue(Registry.CurrentUser, KeyPath, "LicenseKey")
