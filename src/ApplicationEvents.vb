@@ -45,6 +45,11 @@ Public Class ApplicationEvents
     End Function
 
     Private Sub ApplicationEvents_StartupNextInstance(ByVal sender As Object, ByVal e As Microsoft.VisualBasic.ApplicationServices.StartupNextInstanceEventArgs) Handles Me.StartupNextInstance
+        ' The event comes on a worker thread; the windows belong to the WPF application's thread.
+        If Not app.Dispatcher.CheckAccess() Then
+            app.Dispatcher.Invoke(Sub() ApplicationEvents_StartupNextInstance(sender, e))
+            Exit Sub
+        End If
         If e.CommandLine.Count > 0 Then
             e.BringToForeground = True
             ' Copies the read-only command line into a string array, the same form AddImages

@@ -538,117 +538,118 @@ Module General
             Select Case ImageExtension
                 Case ".jpg", ".jpeg"
 
-                    Dim ImageFile2 As New FileStream(ImageName, FileMode.Open, FileAccess.Read, FileShare.Read)
-                    Dim ImageDecode As BitmapDecoder = BitmapDecoder.Create(ImageFile2, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.None)
+                    Using ImageFile2 As New FileStream(ImageName, FileMode.Open, FileAccess.Read, FileShare.Read)
+                        Dim ImageDecode As BitmapDecoder = BitmapDecoder.Create(ImageFile2, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.None)
 
-                    Dim ImageFrame As BitmapFrame = CType(ImageDecode.Frames(0).Clone, BitmapFrame)
-                    Dim ExifData As BitmapMetadata = CType(ImageFrame.Metadata, BitmapMetadata)
+                        Dim ImageFrame As BitmapFrame = CType(ImageDecode.Frames(0).Clone, BitmapFrame)
+                        Dim ExifData As BitmapMetadata = CType(ImageFrame.Metadata, BitmapMetadata)
 
-                    Dim ifd As String
-                    ' The string is converted to a number for this test. Tag numbers below 1000
-                    ' use the first query path and all others use the sub-IFD path. So
-                    ' ExposureTime (33434) and ShutterSpeedValue (37377) are read through the
-                    ' second one.
-                    If ExifTagID < 1000 Then
-                        ifd = "/app1/ifd/exif:{uint=" & ExifTagID & "}"
-                    Else
-                        ifd = "/app1/ifd/exif/subifd:{uint=" & ExifTagID & "}"
-                    End If
-                    Try
-                        ' A missing tag gives Nothing. That reaches the Else branch, where
-                        ' ToString throws and "" is returned.
-                        Dim ExifValue As Object = ExifData.GetQuery(ifd)
-                        ' A rational arrives as one 64-bit value with its two 32-bit halves side
-                        ' by side. FormatTagRational unpacks it.
-                        If TypeOf (ExifValue) Is ULong Then
-
-                            ' In the ExifTags table, 33434 is ExposureTime (&H829A) and 37377 is
-                            ' ShutterSpeedValue (&H9201). Only these two are shown through
-                            ' UFraction; every other rational is shown as a decimal.
-                            If ExifTagID = 33434 Or ExifTagID = 37377 Then 'exposure time in sec or shutterspeed: should be a fraction
-                                Return FormatTagRational(BitConverter.GetBytes(Convert.ToUInt64(ExifValue)), FormatInstr.FRACTION) 'EXIF Store exposure time as a fraction in two elements of ULONG
-                            Else
-                                Return FormatTagRational(BitConverter.GetBytes(Convert.ToUInt64(ExifValue)), FormatInstr.NO_OP)
-                            End If
-
-                        ElseIf TypeOf (ExifValue) Is Long Then
-                            ' Signed values take the same path. A negative Long makes
-                            ' Convert.ToUInt64 throw, so such a value comes back as "".
-                            If ExifTagID = 33434 Or ExifTagID = 37377 Then 'exposure time in sec or shutterspeed: should be a fraction
-                                Return FormatTagRational(BitConverter.GetBytes(Convert.ToUInt64(ExifValue)), FormatInstr.FRACTION) 'EXIF Store exposure time as a fraction in two elements of ULONG
-                            Else
-                                Return FormatTagRational(BitConverter.GetBytes(Convert.ToUInt64(ExifValue)), FormatInstr.NO_OP)
-                            End If
-                        ElseIf IsArray(ExifValue) Then
-                            ' The elements are joined with a space after each one, trailing space
-                            ' included: {8, 8, 8} gives "8 8 8 ".
-                            Dim ExifValueArray As Array = CType(ExifValue, Array)
-                            Dim strValue As String = ""
-                            For Each item In ExifValueArray
-                                strValue = strValue + item.ToString + " "
-                            Next
-                            Return strValue
+                        Dim ifd As String
+                        ' The string is converted to a number for this test. Tag numbers below 1000
+                        ' use the first query path and all others use the sub-IFD path. So
+                        ' ExposureTime (33434) and ShutterSpeedValue (37377) are read through the
+                        ' second one.
+                        If ExifTagID < 1000 Then
+                            ifd = "/app1/ifd/exif:{uint=" & ExifTagID & "}"
                         Else
-                            ' These are the date tags of the ExifTags table: 306 ModifyDate
-                            ' (&H132), 33450 MDPrepDate (&H82AA), 36867 DateTimeOriginal (&H9003),
-                            ' 36868 CreateDate (&H9004) and 50971 PreviewDateTime (&HC71B).
-                            If ExifTagID = 306 Or ExifTagID = 33450 Or ExifTagID = 36867 Or ExifTagID = 36868 Or ExifTagID = 50971 Then
-                                Dim strOut As String = ""
-                                Try
-                                    ' Any failure in the date handling is swallowed here,
-                                    ' including an out-of-range month or day in the Date
-                                    ' constructor. The still-empty strOut is then returned.
-                                    If Not String.IsNullOrEmpty(ExifValue.ToString.Trim) Then
-                                        If Not String.IsNullOrEmpty(DateFormat.Trim) Then
-                                            ' EXIF dates have the form "YYYY:MM:DD HH:MM:SS", so
-                                            ' splitting on colon and space gives exactly six
-                                            ' parts. Any other count leaves strOut empty, so a
-                                            ' formatted request on an odd value returns "" rather
-                                            ' than the raw text.
-                                            Dim parts() As String = ExifValue.ToString.Split(New Char() {":"c, " "c})
-                                            If parts.Length = 6 Then
-                                                ' A non-numeric part becomes 0 instead of throwing.
-                                                Dim year As Integer = 0
-                                                If IsNumeric(parts(0)) Then year = CType(parts(0), Integer)
-                                                Dim month As Integer = 0
-                                                If IsNumeric(parts(1)) Then month = CType(parts(1), Integer)
-                                                Dim day As Integer = 0
-                                                If IsNumeric(parts(2)) Then day = CType(parts(2), Integer)
-                                                Dim hour As Integer = 0
-                                                If IsNumeric(parts(3)) Then hour = CType(parts(3), Integer)
-                                                Dim minute As Integer = 0
-                                                If IsNumeric(parts(4)) Then minute = CType(parts(4), Integer)
-                                                Dim sec As Integer = 0
-                                                If IsNumeric(parts(5)) Then sec = CType(parts(5), Integer)
-                                                ' The caller passes a macro form, as in the comment
-                                                ' in GetIPTCValue. It is converted only when a date
-                                                ' is actually being formatted.
-                                                DateFormat = Main.GetDateFormatFromMacro(DateFormat.Trim)
-                                                ' A zero year, month or day produces no output.
-                                                ' Hour, minute and second may be zero.
-                                                If year > 0 And month > 0 And day > 0 Then
-                                                    Dim dateTaken As New Date(year, month, day, hour, minute, sec)
-                                                    ' Month and day names follow the interface language
-                                                    ' culture, not the system culture.
-                                                    strOut = dateTaken.ToString(DateFormat, System.Globalization.CultureInfo.GetCultureInfo(General.LangCulture).DateTimeFormat)
-                                                End If
-                                            End If
-                                        Else
-                                            ' With no DateFormat, the raw EXIF text is returned
-                                            ' unchanged.
-                                            strOut = ExifValue.ToString()
-                                        End If
-                                    End If
-                                Catch ex As Exception
-                                End Try
-                                Return strOut
-                            Else
-                                Return ExifValue.ToString()
-                            End If
+                            ifd = "/app1/ifd/exif/subifd:{uint=" & ExifTagID & "}"
                         End If
-                    Catch ex As Exception
-                        Return ""
-                    End Try
+                        Try
+                            ' A missing tag gives Nothing. That reaches the Else branch, where
+                            ' ToString throws and "" is returned.
+                            Dim ExifValue As Object = ExifData.GetQuery(ifd)
+                            ' A rational arrives as one 64-bit value with its two 32-bit halves side
+                            ' by side. FormatTagRational unpacks it.
+                            If TypeOf (ExifValue) Is ULong Then
+
+                                ' In the ExifTags table, 33434 is ExposureTime (&H829A) and 37377 is
+                                ' ShutterSpeedValue (&H9201). Only these two are shown through
+                                ' UFraction; every other rational is shown as a decimal.
+                                If ExifTagID = 33434 Or ExifTagID = 37377 Then 'exposure time in sec or shutterspeed: should be a fraction
+                                    Return FormatTagRational(BitConverter.GetBytes(Convert.ToUInt64(ExifValue)), FormatInstr.FRACTION) 'EXIF Store exposure time as a fraction in two elements of ULONG
+                                Else
+                                    Return FormatTagRational(BitConverter.GetBytes(Convert.ToUInt64(ExifValue)), FormatInstr.NO_OP)
+                                End If
+
+                            ElseIf TypeOf (ExifValue) Is Long Then
+                                ' Signed values take the same path. A negative Long makes
+                                ' Convert.ToUInt64 throw, so such a value comes back as "".
+                                If ExifTagID = 33434 Or ExifTagID = 37377 Then 'exposure time in sec or shutterspeed: should be a fraction
+                                    Return FormatTagRational(BitConverter.GetBytes(Convert.ToUInt64(ExifValue)), FormatInstr.FRACTION) 'EXIF Store exposure time as a fraction in two elements of ULONG
+                                Else
+                                    Return FormatTagRational(BitConverter.GetBytes(Convert.ToUInt64(ExifValue)), FormatInstr.NO_OP)
+                                End If
+                            ElseIf IsArray(ExifValue) Then
+                                ' The elements are joined with a space after each one, trailing space
+                                ' included: {8, 8, 8} gives "8 8 8 ".
+                                Dim ExifValueArray As Array = CType(ExifValue, Array)
+                                Dim strValue As String = ""
+                                For Each item In ExifValueArray
+                                    strValue = strValue + item.ToString + " "
+                                Next
+                                Return strValue
+                            Else
+                                ' These are the date tags of the ExifTags table: 306 ModifyDate
+                                ' (&H132), 33450 MDPrepDate (&H82AA), 36867 DateTimeOriginal (&H9003),
+                                ' 36868 CreateDate (&H9004) and 50971 PreviewDateTime (&HC71B).
+                                If ExifTagID = 306 Or ExifTagID = 33450 Or ExifTagID = 36867 Or ExifTagID = 36868 Or ExifTagID = 50971 Then
+                                    Dim strOut As String = ""
+                                    Try
+                                        ' Any failure in the date handling is swallowed here,
+                                        ' including an out-of-range month or day in the Date
+                                        ' constructor. The still-empty strOut is then returned.
+                                        If Not String.IsNullOrEmpty(ExifValue.ToString.Trim) Then
+                                            If Not String.IsNullOrEmpty(DateFormat.Trim) Then
+                                                ' EXIF dates have the form "YYYY:MM:DD HH:MM:SS", so
+                                                ' splitting on colon and space gives exactly six
+                                                ' parts. Any other count leaves strOut empty, so a
+                                                ' formatted request on an odd value returns "" rather
+                                                ' than the raw text.
+                                                Dim parts() As String = ExifValue.ToString.Split(New Char() {":"c, " "c})
+                                                If parts.Length = 6 Then
+                                                    ' A non-numeric part becomes 0 instead of throwing.
+                                                    Dim year As Integer = 0
+                                                    If IsNumeric(parts(0)) Then year = CType(parts(0), Integer)
+                                                    Dim month As Integer = 0
+                                                    If IsNumeric(parts(1)) Then month = CType(parts(1), Integer)
+                                                    Dim day As Integer = 0
+                                                    If IsNumeric(parts(2)) Then day = CType(parts(2), Integer)
+                                                    Dim hour As Integer = 0
+                                                    If IsNumeric(parts(3)) Then hour = CType(parts(3), Integer)
+                                                    Dim minute As Integer = 0
+                                                    If IsNumeric(parts(4)) Then minute = CType(parts(4), Integer)
+                                                    Dim sec As Integer = 0
+                                                    If IsNumeric(parts(5)) Then sec = CType(parts(5), Integer)
+                                                    ' The caller passes a macro form, as in the comment
+                                                    ' in GetIPTCValue. It is converted only when a date
+                                                    ' is actually being formatted.
+                                                    DateFormat = Main.GetDateFormatFromMacro(DateFormat.Trim)
+                                                    ' A zero year, month or day produces no output.
+                                                    ' Hour, minute and second may be zero.
+                                                    If year > 0 And month > 0 And day > 0 Then
+                                                        Dim dateTaken As New Date(year, month, day, hour, minute, sec)
+                                                        ' Month and day names follow the interface language
+                                                        ' culture, not the system culture.
+                                                        strOut = dateTaken.ToString(DateFormat, System.Globalization.CultureInfo.GetCultureInfo(General.LangCulture).DateTimeFormat)
+                                                    End If
+                                                End If
+                                            Else
+                                                ' With no DateFormat, the raw EXIF text is returned
+                                                ' unchanged.
+                                                strOut = ExifValue.ToString()
+                                            End If
+                                        End If
+                                    Catch ex As Exception
+                                    End Try
+                                    Return strOut
+                                Else
+                                    Return ExifValue.ToString()
+                                End If
+                            End If
+                        Catch ex As Exception
+                            Return ""
+                        End Try
+                    End Using
                 ' Only JPEG files are read; every other extension gives "".
                 Case Else
                     Return ""
@@ -719,48 +720,49 @@ Module General
             Case Else
                 Return ""
         End Select
-        Dim ImageFile2 As New FileStream(ImageName, FileMode.Open, FileAccess.Read, FileShare.Read)
-        Dim ImageDecode As BitmapDecoder = BitmapDecoder.Create(ImageFile2, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.None)
-        Dim ImageFrame As BitmapFrame = CType(ImageDecode.Frames(0).Clone, BitmapFrame)
-        Dim ImageMetadata As BitmapMetadata = CType(ImageFrame.Metadata, BitmapMetadata)
-        ' The tag name goes into the query exactly as given, spaces included. Spaces are removed
-        ' only for the date-name test below.
-        Dim Result As Object = ImageMetadata.GetQuery("/app13/{ushort=0}/{ulonglong=61857348781060}/iptc/{str=" & IPTCTag & "}")
-        If Result Is Nothing Then
-            Return ""
-        End If
-        ' Lets both "Date Created" and "DateCreated" match the date names.
-        Dim cleanTag As String = IPTCTag.Replace(" ", "")
-        If IsArray(Result) Then
-            Dim resultAR As Array = CType(Result, Array)
-            For Each item In resultAR
-                ' Repeated fields, such as several keywords, come back as an array. They are
-                ' joined with a space after each one, trailing space included.
-                IPTCOut = IPTCOut + item.ToString + " "
-            Next
-        ElseIf cleanTag = "DateSent" Or cleanTag = "ReleaseDate" Or cleanTag = "ExpirationDate" Or cleanTag = "ReferenceDate" Or cleanTag = "DateCreated" Or cleanTag = "DigitalCreationDate" Then
-            Dim _DateSent As String = Result.ToString
-            If Not String.IsNullOrEmpty(DateFormat.Trim) Then
-                ' IPTC dates are eight digits, YYYYMMDD. The raw text is returned when the length
-                ' differs, when DateFormat is empty, or when TryParse rejects the value.
-                If Result.ToString.Length = 8 Then
-                    Dim _Year As String = Result.ToString.Substring(0, 4)
-                    Dim _Month As String = Result.ToString.Substring(4, 2)
-                    Dim _Day As String = Result.ToString.Substring(6, 2)
-                    DateFormat = Main.GetDateFormatFromMacro(DateFormat.Trim) '%d-%m-%Y
-                    Dim dateTaken As DateTime
-                    ' The pieces are rebuilt as YYYY-MM-DD so TryParse can read them. An
-                    ' impossible date such as month 13 fails the parse instead of throwing.
-                    If DateTime.TryParse(_Year + "-" + _Month + "-" + _Day, dateTaken) Then
-                        _DateSent = dateTaken.ToString(DateFormat, System.Globalization.CultureInfo.GetCultureInfo(General.LangCulture).DateTimeFormat)
+        Using ImageFile2 As New FileStream(ImageName, FileMode.Open, FileAccess.Read, FileShare.Read)
+            Dim ImageDecode As BitmapDecoder = BitmapDecoder.Create(ImageFile2, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.None)
+            Dim ImageFrame As BitmapFrame = CType(ImageDecode.Frames(0).Clone, BitmapFrame)
+            Dim ImageMetadata As BitmapMetadata = CType(ImageFrame.Metadata, BitmapMetadata)
+            ' The tag name goes into the query exactly as given, spaces included. Spaces are removed
+            ' only for the date-name test below.
+            Dim Result As Object = ImageMetadata.GetQuery("/app13/{ushort=0}/{ulonglong=61857348781060}/iptc/{str=" & IPTCTag & "}")
+            If Result Is Nothing Then
+                Return ""
+            End If
+            ' Lets both "Date Created" and "DateCreated" match the date names.
+            Dim cleanTag As String = IPTCTag.Replace(" ", "")
+            If IsArray(Result) Then
+                Dim resultAR As Array = CType(Result, Array)
+                For Each item In resultAR
+                    ' Repeated fields, such as several keywords, come back as an array. They are
+                    ' joined with a space after each one, trailing space included.
+                    IPTCOut = IPTCOut + item.ToString + " "
+                Next
+            ElseIf cleanTag = "DateSent" Or cleanTag = "ReleaseDate" Or cleanTag = "ExpirationDate" Or cleanTag = "ReferenceDate" Or cleanTag = "DateCreated" Or cleanTag = "DigitalCreationDate" Then
+                Dim _DateSent As String = Result.ToString
+                If Not String.IsNullOrEmpty(DateFormat.Trim) Then
+                    ' IPTC dates are eight digits, YYYYMMDD. The raw text is returned when the length
+                    ' differs, when DateFormat is empty, or when TryParse rejects the value.
+                    If Result.ToString.Length = 8 Then
+                        Dim _Year As String = Result.ToString.Substring(0, 4)
+                        Dim _Month As String = Result.ToString.Substring(4, 2)
+                        Dim _Day As String = Result.ToString.Substring(6, 2)
+                        DateFormat = Main.GetDateFormatFromMacro(DateFormat.Trim) '%d-%m-%Y
+                        Dim dateTaken As DateTime
+                        ' The pieces are rebuilt as YYYY-MM-DD so TryParse can read them. An
+                        ' impossible date such as month 13 fails the parse instead of throwing.
+                        If DateTime.TryParse(_Year + "-" + _Month + "-" + _Day, dateTaken) Then
+                            _DateSent = dateTaken.ToString(DateFormat, System.Globalization.CultureInfo.GetCultureInfo(General.LangCulture).DateTimeFormat)
+                        End If
                     End If
                 End If
+                IPTCOut = _DateSent
+            Else
+                IPTCOut = Result.ToString
             End If
-            IPTCOut = _DateSent
-        Else
-            IPTCOut = Result.ToString
-        End If
-        Return IPTCOut
+            Return IPTCOut
+        End Using
     End Function
 
     ''' <summary>

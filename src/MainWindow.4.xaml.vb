@@ -26,8 +26,9 @@ Partial Public Class MainWindow
     ''' </summary>
     Public Function GetRegValue(ByVal HKey As RegistryKey, ByVal SubKey As String, ByVal ValueName As String) As String
         Try
-            Dim rk As RegistryKey = HKey.CreateSubKey(SubKey)
-            Return CStr(rk.GetValue(ValueName))
+            Using rk As RegistryKey = HKey.CreateSubKey(SubKey)
+                Return CStr(rk.GetValue(ValueName))
+            End Using
         Catch ex As Exception
             Return ""
         End Try
@@ -177,7 +178,7 @@ Partial Public Class MainWindow
             Case WatermarkPosition.BottomCenter
                 Padding = "<PaddingTop>0</PaddingTop>" + vbCrLf +
                           "<PaddingBottom>" + PadTop + "</PaddingBottom>" + vbCrLf +
-                          "<PaddingLeft>" + CStr(-1 * CInt(padleft)) + "</PaddingLeft>" + vbCrLf +
+                          "<PaddingLeft>" + CStr(-2 * CInt(padleft)) + "</PaddingLeft>" + vbCrLf +
                           "<PaddingRight>0</PaddingRight>"
             Case WatermarkPosition.BottomRight
                 Padding = "<PaddingTop>0</PaddingTop>" + vbCrLf +

@@ -92,9 +92,11 @@ Partial Public Class MainWindow
         If Directory.Exists(TempFolder) Then
             Dim d As New DirectoryInfo(TempFolder)
             For Each fi As System.IO.FileInfo In d.GetFiles
-
-                fi.Delete()
-
+                ' A file that is still held open stays in the folder.
+                Try
+                    fi.Delete()
+                Catch ex As Exception
+                End Try
             Next
 
         End If

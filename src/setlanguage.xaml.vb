@@ -16,10 +16,11 @@ Public Class SetLanguage
         DoEvents()
         Try
             Dim url As String = "http://www.landaren.example/Products/uMark/Lang/default.xml"
-            Dim webClient As New System.Net.WebClient()
-            webClient.Encoding = System.Text.Encoding.UTF8
-            Dim result As String = webClient.DownloadString(url)
-            webClient.Dispose()
+            Dim result As String
+            Using webClient As New System.Net.WebClient()
+                webClient.Encoding = System.Text.Encoding.UTF8
+                result = webClient.DownloadString(url)
+            End Using
             lbLanguages.Items.Clear()
             Dim tempDoc As New XmlDocument
             tempDoc.LoadXml(result)
@@ -43,7 +44,7 @@ Public Class SetLanguage
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As RoutedEventArgs) Handles Button1.Click
-        If CType(cmbLanguage.SelectedItem, ComboBoxItem).Tag <> Lang Then
+        If cmbLanguage.SelectedIndex > -1 AndAlso CType(cmbLanguage.SelectedItem, ComboBoxItem).Tag <> Lang Then
             Lang = CType(cmbLanguage.SelectedItem, ComboBoxItem).Tag
             SetRegValue(Microsoft.Win32.Registry.CurrentUser, "Software\Landaren\uMark 5", "Lang", Lang)
             MsgBox(Phrases.Item("183"), MsgBoxStyle.Information)
@@ -111,7 +112,7 @@ Public Class SetLanguage
                 Dim url As String = "http://www.landaren.example/Products/uMark/Lang/"
                 url += CType(lbLanguages.SelectedItem, ListBoxItem).Tag
                 Dim tmp As String = System.IO.Path.GetTempPath
-                tmp += CType(lbLanguages.SelectedItem, ListBoxItem).Tag
+                tmp += System.IO.Path.GetFileName(CType(lbLanguages.SelectedItem, ListBoxItem).Tag)
                 Dim Dir As String = System.AppDomain.CurrentDomain.BaseDirectory & "Languages\"
                 Using webClient As New System.Net.WebClient()
                     webClient.DownloadFile(url, tmp)
