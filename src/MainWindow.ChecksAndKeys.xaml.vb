@@ -73,8 +73,8 @@ Partial Public Class MainWindow
         ' Modifiers must equal Control exactly, so Ctrl+Shift+S or Ctrl+Alt+S does not trigger
         ' this.
         If e.Key = Input.Key.S And Keyboard.Modifiers = ModifierKeys.Control Then
-            ' Both arguments are Nothing, so Button3_Click must not read sender or e.
-            Button3_Click(Nothing, Nothing)
+            ' Both arguments are Nothing, so btnStart_Click must not read sender or e.
+            btnStart_Click(Nothing, Nothing)
         End If
     End Sub
 

@@ -45,8 +45,8 @@ Partial Public Class MainWindow
             btnSaveWatermark.IsEnabled = False
             btnMoveUp.IsEnabled = False
             btnMoveDown.IsEnabled = False 'WaterMark List (Outer List)
-            Button3.IsEnabled = False
-            MenuItem5.IsEnabled = False
+            btnStart.IsEnabled = False
+            mniWatermark.IsEnabled = False
             lvWatermarks.ContextMenu.IsEnabled = False 'WaterMark List (Outer List)
             CanvasOuter.Visibility = Visibility.Hidden
         Else
@@ -55,8 +55,8 @@ Partial Public Class MainWindow
             btnDelete.IsEnabled = True
             btnMoveUp.IsEnabled = True
             btnMoveDown.IsEnabled = True 'WaterMark List (Outer List)
-            Button3.IsEnabled = True
-            MenuItem5.IsEnabled = True
+            btnStart.IsEnabled = True
+            mniWatermark.IsEnabled = True
             lvWatermarks.ContextMenu.IsEnabled = True 'WaterMark List (Outer List)
             CanvasOuter.Visibility = Visibility.Visible
         End If
@@ -295,7 +295,7 @@ Partial Public Class MainWindow
         ImportOldSettings()
     End Sub
 
-    Private Sub MenuItem10_Click(sender As Object, e As RoutedEventArgs) Handles MenuItem10.Click
+    Private Sub mniAbout_Click(sender As Object, e As RoutedEventArgs) Handles mniAbout.Click
         Dim AboutuMark As New About
         AboutuMark.ShowDialog()
     End Sub
@@ -311,7 +311,7 @@ Partial Public Class MainWindow
         End If
     End Sub
 
-    Private Sub MenuItem11_Click(sender As Object, e As RoutedEventArgs) Handles MenuItem11.Click
+    Private Sub mniSupport_Click(sender As Object, e As RoutedEventArgs) Handles mniSupport.Click
         Process.Start("http://www.vendor.example/Contact.aspx?s=uMark")
     End Sub
 
@@ -320,7 +320,7 @@ Partial Public Class MainWindow
         Tip.ShowDialog()
     End Sub
 
-    Private Sub MenuItem12_Click(sender As Object, e As RoutedEventArgs) Handles MenuItem12.Click
+    Private Sub mniVideoTutorials_Click(sender As Object, e As RoutedEventArgs) Handles mniVideoTutorials.Click
         Process.Start("http://www.vendor.example/Products/umark/Videos.aspx")
     End Sub
 
@@ -333,7 +333,7 @@ Partial Public Class MainWindow
         btnChkImages.IsEnabled = False
         btnAddWatermark.IsEnabled = False
         btnDelete.IsEnabled = False
-        Button1.IsEnabled = False
+        btnAddImages.IsEnabled = False
         btnDeleteWaterMark.IsEnabled = False
         btnFullSize.IsEnabled = False
         btnFitScreen.IsEnabled = False
@@ -343,11 +343,11 @@ Partial Public Class MainWindow
         btnMoveUp.IsEnabled = False
         btnMoveDown.IsEnabled = False
         btnDelete.IsEnabled = False
-        Button3.IsEnabled = False
+        btnStart.IsEnabled = False
         btnSaveWatermark.IsEnabled = False
         Cursor = Cursors.Wait
-        MenuItem5.IsEnabled = False
-        MenuItem1.IsEnabled = False
+        mniWatermark.IsEnabled = False
+        mniFile.IsEnabled = False
         lvWatermarks.IsEnabled = False
         lstImages.ContextMenu.IsEnabled = False
         lvWatermarks.ContextMenu.IsEnabled = False
@@ -358,7 +358,7 @@ Partial Public Class MainWindow
         btnChkImages.IsEnabled = True
         btnAddWatermark.IsEnabled = True
         btnDelete.IsEnabled = True
-        Button1.IsEnabled = True
+        btnAddImages.IsEnabled = True
         btnDeleteWaterMark.IsEnabled = True
         btnFullSize.IsEnabled = True
         btnFitScreen.IsEnabled = True
@@ -368,11 +368,11 @@ Partial Public Class MainWindow
         btnMoveUp.IsEnabled = True
         btnMoveDown.IsEnabled = True
         btnDelete.IsEnabled = True
-        Button3.IsEnabled = True
+        btnStart.IsEnabled = True
         btnSaveWatermark.IsEnabled = True
         Cursor = Cursors.Arrow
-        MenuItem5.IsEnabled = True
-        MenuItem1.IsEnabled = True
+        mniWatermark.IsEnabled = True
+        mniFile.IsEnabled = True
         lvWatermarks.IsEnabled = True
         lstImages.ContextMenu.IsEnabled = True
         lvWatermarks.ContextMenu.IsEnabled = True
@@ -382,7 +382,7 @@ Partial Public Class MainWindow
         RemoveAllWateMarks()
     End Sub
 
-    Private Sub mniRemoveSelectedWaterMark_Click(sender As Object, e As RoutedEventArgs) Handles mniRemoveSelectedWaterMark.Click, MenuItem6.Click
+    Private Sub mniRemoveSelectedWaterMark_Click(sender As Object, e As RoutedEventArgs) Handles mniRemoveSelectedWaterMark.Click, mniRemoveSelectedWaterMark2.Click
         RemoveSelectedWatermark()
     End Sub
 
@@ -419,7 +419,7 @@ Partial Public Class MainWindow
         RemoveSelectedWatermark()
     End Sub
 
-    Private Sub MenuItem13_Click(sender As Object, e As RoutedEventArgs) Handles MenuItem13.Click
+    Private Sub mniHelpFile_Click(sender As Object, e As RoutedEventArgs) Handles mniHelpFile.Click
         ' The help file is resolved per language under the application folder.
         Process.Start(AppDomain.CurrentDomain.BaseDirectory + "Languages\" + Lang + "\uMark.chm")
     End Sub
@@ -455,30 +455,30 @@ Partial Public Class MainWindow
         Return CInt(ver(0)) * 100 + CInt(ver(1))
     End Function
 
-    Private Sub MenuItemFB_Click(sender As Object, e As RoutedEventArgs) Handles MenuItemFB.Click
+    Private Sub mniFacebook_Click(sender As Object, e As RoutedEventArgs) Handles mniFacebook.Click
         Process.Start("http://www.social.example/product-page")
     End Sub
-    Private Sub Image4_MouseDown(sender As Object, e As MouseButtonEventArgs) Handles Image4.MouseDown
+    Private Sub imgFacebook_MouseDown(sender As Object, e As MouseButtonEventArgs) Handles imgFacebook.MouseDown
         Process.Start("http://www.social.example/product-page")
     End Sub
-    Private Sub Image5_MouseDown(sender As Object, e As MouseButtonEventArgs) Handles Image5.MouseDown
+    Private Sub imgBlog_MouseDown(sender As Object, e As MouseButtonEventArgs) Handles imgBlog.MouseDown
         Process.Start("http://www.vendor.example/Products/uMark/Blog/")
     End Sub
-    Private Sub Image6_MouseDown(sender As Object, e As MouseButtonEventArgs) Handles Image6.MouseDown
+    Private Sub imgTwitter_MouseDown(sender As Object, e As MouseButtonEventArgs) Handles imgTwitter.MouseDown
         Process.Start("https://www.microblog.example/product-page")
     End Sub
-    Private Sub Image7_MouseDown(sender As Object, e As MouseButtonEventArgs) Handles Image7.MouseDown
+    Private Sub imgGooglePlus_MouseDown(sender As Object, e As MouseButtonEventArgs) Handles imgGooglePlus.MouseDown
         Process.Start("https://www.community.example/product-page/posts")
     End Sub
 
-    Private Sub MenuItemWT_Click(sender As Object, e As RoutedEventArgs) Handles MenuItemWT.Click
+    Private Sub mniBlog_Click(sender As Object, e As RoutedEventArgs) Handles mniBlog.Click
         Process.Start("http://www.vendor.example/Products/uMark/Blog/")
     End Sub
 
     ''' <summary>
     ''' The item's Tag text is shown as a message, and nothing happens when the Tag is empty.
     ''' </summary>
-    Private Sub ListBoxItem1_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs)
+    Private Sub ImageItem_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs)
         Dim ToolTipText As String = CStr(CType(sender, ListBoxItem).Tag)
         If Not String.IsNullOrEmpty(ToolTipText) Then
             MsgBox(ToolTipText, MsgBoxStyle.Exclamation)

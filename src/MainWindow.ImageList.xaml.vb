@@ -26,45 +26,45 @@ Partial Public Class MainWindow
     Private Sub SetLanguage()
         Try
             If Lang <> "en" Then
-                MenuItem1.Header = Phrases("20")
-                MenuItem5.Header = Phrases("46")
+                mniFile.Header = Phrases("20")
+                mniWatermark.Header = Phrases("46")
                 mniOptions.Header = Phrases("49")
                 mniHelp.Header = Phrases("23")
-                MenuItem3.Header = Phrases("7")
-                MenuItem9.Header = Phrases("5")
+                mniAddImages.Header = Phrases("7")
+                mniAddFolder.Header = Phrases("5")
                 mnuStartWatermarking.Header = Phrases("40")
-                MenuItem2.Header = Phrases("19")
+                mniExit.Header = Phrases("19")
                 mniAddFilter.Header = Phrases("297")
                 mniAddFilter2.Header = Phrases("297")
                 mniAddTextWaterMark2.Header = Phrases("9")
                 mniAddImageWaterMark2.Header = Phrases("6")
                 mniAddSaveWateMarks.Header = Phrases("8")
-                MenuItem6.Header = Phrases("35")
-                MenuItem4.Header = Phrases("27")
-                MenuItem8.Header = Phrases("26")
-                MenuItem7.Header = Phrases("36")
+                mniRemoveSelectedWaterMark2.Header = Phrases("35")
+                mniMoveUp.Header = Phrases("27")
+                mniMoveDown.Header = Phrases("26")
+                mniSaveWatermark.Header = Phrases("36")
                 mnuImportSettings.Header = Phrases("25")
                 mniExplorerContext.Header = Phrases("39")
                 mniLanguage.Header = Phrases("50")
-                MenuItem13.Header = Phrases("24")
-                MenuItem12.Header = Phrases("43")
-                MenuItem11.Header = Phrases("13")
+                mniHelpFile.Header = Phrases("24")
+                mniVideoTutorials.Header = Phrases("43")
+                mniSupport.Header = Phrases("13")
                 mnuTips.Header = Phrases("38")
                 mniRegister.Header = Phrases("31")
                 mnuCheckLatestVersion.Header = Phrases("12")
-                MenuItem10.Header = Phrases("3")
-                MenuItemFB.Header = Phrases("42")
-                MenuItemWT.Header = Phrases("44")
+                mniAbout.Header = Phrases("3")
+                mniFacebook.Header = Phrases("42")
+                mniBlog.Header = Phrases("44")
                 mniAutoRotateImages.Header = Phrases("227")
                 lblActualSize.Content = Phrases("4")
                 lblFitScreen.Content = Phrases("21")
                 lblZoomIn.Content = Phrases("47")
                 lblZoomOut.Content = Phrases("48")
                 lblFullScreen.Content = Phrases("22")
-                Image4.ToolTip = Phrases("42")
-                Image5.ToolTip = Phrases("266")
-                Image6.ToolTip = Phrases("264")
-                Image7.ToolTip = Phrases("265")
+                imgFacebook.ToolTip = Phrases("42")
+                imgBlog.ToolTip = Phrases("266")
+                imgTwitter.ToolTip = Phrases("264")
+                imgGooglePlus.ToolTip = Phrases("265")
                 mniAddBorder.Header = Phrases("263")
                 mniAddBorder2.Header = Phrases("263")
                 mniAddShape.Header = Phrases("262")
@@ -178,7 +178,7 @@ Partial Public Class MainWindow
 
 #Region "Tab Control"
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button1.Click, MenuItem3.Click
+    Private Sub btnAddImages_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnAddImages.Click, mniAddImages.Click
         Try
 
 
@@ -295,7 +295,7 @@ Partial Public Class MainWindow
                 stf.Children.Add(lbl)
 
                 lsb.Content = stf
-                AddHandler lsb.MouseDoubleClick, AddressOf ListBoxItem1_MouseDoubleClick
+                AddHandler lsb.MouseDoubleClick, AddressOf ImageItem_MouseDoubleClick
 
                 lstImages.Items.Add(lsb)
 
@@ -427,7 +427,7 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Private Sub MenuItem2_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles MenuItem2.Click
+    Private Sub mniExit_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles mniExit.Click
         Application.Current.Shutdown()
 
     End Sub

@@ -32,7 +32,7 @@ Partial Public Class MainWindow
         End If
     End Sub
 
-    Private Sub btnAddFolder_Click(sender As Object, e As RoutedEventArgs) Handles btnAddFolder.Click, MenuItem9.Click
+    Private Sub btnAddFolder_Click(sender As Object, e As RoutedEventArgs) Handles btnAddFolder.Click, mniAddFolder.Click
         Try
             ImageAmountMsg = False
             Dim fldDialog As New System.Windows.Forms.FolderBrowserDialog

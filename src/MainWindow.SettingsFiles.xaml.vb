@@ -10,7 +10,7 @@ Partial Public Class MainWindow
     ''' Writes the watermark list, the filter, the copyright flag and the borders and shadow into
     ''' the named .ucs file of SettingsDir, in the layout that LoadSetting reads back.
     ''' </summary>
-    Private Sub btnSaveWatermark_Click(sender As Object, e As RoutedEventArgs) Handles btnSaveWatermark.Click, MenuItem7.Click
+    Private Sub btnSaveWatermark_Click(sender As Object, e As RoutedEventArgs) Handles btnSaveWatermark.Click, mniSaveWatermark.Click
         Try
             Dim SettingName As String = InputBox(Phrases("560"), Phrases("36")).Trim
             If SettingName = "" Then Return

@@ -13,10 +13,10 @@ Partial Public Class MainWindow
     ''' turn and saves its render in its output folder and format, or as a page of uMark.pdf. A failed
     ''' image is counted and its list row's Tag holds the reason. sender and e are not read.
     ''' </summary>
-    Private Sub Button3_Click(sender As Object, e As RoutedEventArgs) Handles Button3.Click, mnuStartWatermarking.Click
+    Private Sub btnStart_Click(sender As Object, e As RoutedEventArgs) Handles btnStart.Click, mnuStartWatermarking.Click
         Try
             ' Ctrl+S and the menu item reach here while Start is off (no image, or a run going on).
-            If Not Button3.IsEnabled Then Exit Sub
+            If Not btnStart.IsEnabled Then Exit Sub
             OutputFormat.Owner = Me
             OutputFormat.ShowDialog()
             If Not OutputFormat.Accepted Then Exit Sub

@@ -370,7 +370,7 @@ Partial Public Class MainWindow
         If lvItem IsNot Nothing AndAlso TypeOf lvItem.Tag Is Watermark Then Handle_DoubleClick(FindLabel(CType(lvItem.Tag, Watermark).LabelName), e)
     End Sub
 
-    Private Sub btnMoveUp_Click(sender As Object, e As RoutedEventArgs) Handles btnMoveUp.Click, MenuItem4.Click
+    Private Sub btnMoveUp_Click(sender As Object, e As RoutedEventArgs) Handles btnMoveUp.Click, mniMoveUp.Click
         Try
             MoveSelectedWatermark(-1)
         Catch ex As Exception
@@ -378,7 +378,7 @@ Partial Public Class MainWindow
         End Try
     End Sub
 
-    Private Sub btnMoveDown_Click(sender As Object, e As RoutedEventArgs) Handles btnMoveDown.Click, MenuItem8.Click
+    Private Sub btnMoveDown_Click(sender As Object, e As RoutedEventArgs) Handles btnMoveDown.Click, mniMoveDown.Click
         Try
             MoveSelectedWatermark(1)
         Catch ex As Exception
