@@ -43,36 +43,36 @@ Partial Public Class About
             hpluMarkHome.Inlines.Add(General.Phrases.Item("162"))
             hplSupport.Inlines.Clear()
             hplSupport.Inlines.Add(General.Phrases.Item("13"))
-            Image4.ToolTip = General.Phrases.Item("42")
-            Image5.ToolTip = General.Phrases.Item("266")
-            Image6.ToolTip = General.Phrases.Item("264")
-            Image7.ToolTip = General.Phrases.Item("265")
+            imgFacebook.ToolTip = General.Phrases.Item("42")
+            imgBlog.ToolTip = General.Phrases.Item("266")
+            imgTwitter.ToolTip = General.Phrases.Item("264")
+            imgGooglePlus.ToolTip = General.Phrases.Item("265")
             gbCredits.Header = General.Phrases.Item("163")
         End If
     End Sub
 
-    Private Sub Image4_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles Image4.MouseDown
+    Private Sub imgFacebook_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles imgFacebook.MouseDown
         Dim proc As New System.Diagnostics.Process
         proc.StartInfo.FileName = "http://social.example/facebook"
         proc.Start()
         proc.Dispose()
     End Sub
 
-    Private Sub Image5_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles Image5.MouseDown
+    Private Sub imgBlog_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles imgBlog.MouseDown
         Dim proc As New System.Diagnostics.Process
         proc.StartInfo.FileName = "http://www.vendor.example/Products/uMark/Blog/"
         proc.Start()
         proc.Dispose()
     End Sub
 
-    Private Sub Image6_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles Image6.MouseDown
+    Private Sub imgTwitter_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles imgTwitter.MouseDown
         Dim proc As New System.Diagnostics.Process
         proc.StartInfo.FileName = "https://social.example/twitter"
         proc.Start()
         proc.Dispose()
     End Sub
 
-    Private Sub Image7_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles Image7.MouseDown
+    Private Sub imgGooglePlus_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles imgGooglePlus.MouseDown
         Dim proc As New System.Diagnostics.Process
         proc.StartInfo.FileName = "https://social.example/googleplus"
         proc.Start()

@@ -32,17 +32,17 @@ Partial Public Class ImportSettings
         If ImportType = 1 Then
             txtNote.Text = General.Phrases("299")
             lblImport.Content = General.Phrases("314")
-            BUttonIcon.Source = New BitmapImage(New Uri("/uMark5;component/Images/import_icon.png", UriKind.Relative))
+            imgImport.Source = New BitmapImage(New Uri("/uMark5;component/Images/import_icon.png", UriKind.Relative))
             Me.Title = General.Phrases("299")
         ElseIf ImportType = 2 Then
             lblImport.Content = General.Phrases("301")
             txtNote.Text = General.Phrases("300")
-            BUttonIcon.Source = New BitmapImage(New Uri("/uMark5;component/Images/export.png", UriKind.Relative))
+            imgImport.Source = New BitmapImage(New Uri("/uMark5;component/Images/export.png", UriKind.Relative))
             Me.Title = General.Phrases("301")
         Else
             txtNote.Text = General.Phrases("168")
             lblImport.Content = General.Phrases("169")
-            BUttonIcon.Source = New BitmapImage(New Uri("/uMark5;component/Images/import_icon.png", UriKind.Relative))
+            imgImport.Source = New BitmapImage(New Uri("/uMark5;component/Images/import_icon.png", UriKind.Relative))
             Me.Title = General.Phrases("169")
         End If
     End Sub
@@ -55,7 +55,7 @@ Partial Public Class ImportSettings
             Me.txtDirectory.Text = fldDialog.SelectedPath
         End If
     End Sub
-    Private Sub Button1_Click(sender As Object, e As RoutedEventArgs) Handles Button1.Click
+    Private Sub btnImport_Click(sender As Object, e As RoutedEventArgs) Handles btnImport.Click
         ' The dialog is accepted without checking the folder text.
         Me.DialogResult = True
         Close()

@@ -7,7 +7,7 @@ Imports System.Windows.Input
 Public Class SetLanguage
 
 
-    Private Sub Hyperlink1_Click(sender As Object, e As RoutedEventArgs) Handles Hyperlink1.Click
+    Private Sub hplMoreLanguages_Click(sender As Object, e As RoutedEventArgs) Handles hplMoreLanguages.Click
         gbLanguages.Visibility = Windows.Visibility.Visible
         Dim lbItem As New ListBoxItem
         lbItem.Content = Phrases.Item("181")
@@ -43,7 +43,7 @@ Public Class SetLanguage
         End Try
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As RoutedEventArgs) Handles Button1.Click
+    Private Sub btnOK_Click(sender As Object, e As RoutedEventArgs) Handles btnOK.Click
         If cmbLanguage.SelectedIndex > -1 AndAlso CType(cmbLanguage.SelectedItem, ComboBoxItem).Tag <> Lang Then
             Lang = CType(cmbLanguage.SelectedItem, ComboBoxItem).Tag
             SetRegValue(Microsoft.Win32.Registry.CurrentUser, "Software\Landaren\uMark 5", "Lang", Lang)
@@ -58,10 +58,10 @@ Public Class SetLanguage
 
             lblSelect.Content = Phrases.Item("50")
 
-            Button1.Content = Phrases.Item("99")
+            btnOK.Content = Phrases.Item("99")
 
-            Hyperlink1.Inlines.Clear()
-            Hyperlink1.Inlines.Add(Phrases.Item("178"))
+            hplMoreLanguages.Inlines.Clear()
+            hplMoreLanguages.Inlines.Add(Phrases.Item("178"))
 
             gbLanguages.Header = Phrases.Item("179")
 
