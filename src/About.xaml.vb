@@ -13,10 +13,10 @@ Partial Public Class About
     ''' uses Register_Click instead.
     ''' </summary>
     Private Sub Hyperlink_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
-        Dim onweb As Hyperlink = CType(sender, Hyperlink)
+        Dim Link As Hyperlink = CType(sender, Hyperlink)
 
-        If onweb IsNot Nothing Then
-            Dim url As String = onweb.NavigateUri.ToString()
+        If Link IsNot Nothing Then
+            Dim url As String = Link.NavigateUri.ToString()
             Dim proc As New System.Diagnostics.Process
             ' With the .NET Framework default of shell execute, a URL as FileName opens in the
             ' default browser.
@@ -85,8 +85,8 @@ Partial Public Class About
     ''' </summary>
     Private Sub Register_Click(sender As Object, e As RoutedEventArgs)
         Me.Close()
-        Dim err As New Key
-        err.ShowDialog()
+        Dim RegisterKey As New Key
+        RegisterKey.ShowDialog()
     End Sub
 
     Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnOk.Click

@@ -21,16 +21,14 @@ Public Class ErrorWindow
         Using client As New WebClient()
             Try
 
-                Dim Error_mesg As String = txtErrorMesage.Text
-
                 Dim values As NameValueCollection = New NameValueCollection()
-                values.Add("err", Error_mesg)
+                values.Add("err", txtErrorMesage.Text)
                 values.Add("email", email)
                 values.Add("p", "2")
                 Dim response = client.UploadValues("http://www.errorreports.example/PostError.ashx", "POST", values)
-                Dim totalNew As String = (New UTF8Encoding).GetString(response)
+                Dim Reply As String = (New UTF8Encoding).GetString(response)
                 ' A reply of exactly "0" means failure; any other reply counts as success.
-                If totalNew = "0" Then
+                If Reply = "0" Then
                     ShowSendingErrorMessageBox()
                 Else
                     MsgBox(General.Phrases.Item("228"))

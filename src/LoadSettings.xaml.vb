@@ -19,18 +19,18 @@ Partial Public Class LoadSettings
         If IO.Directory.Exists(SettingsDir) Then
             Dim AutoLoadSetting As String = Main.GetRegValue(Microsoft.Win32.Registry.CurrentUser, "Software\Landaren\uMark 5", "AutoLoadSetting")
             For Each _file As String In IO.Directory.GetFiles(SettingsDir, "*.ucs")
-                Dim lst As New Label
-                lst.Padding = New Thickness(0)
-                Dim _data As String = System.IO.Path.GetFileNameWithoutExtension(_file)
-                lst.Content = _data
+                Dim lbl As New Label
+                lbl.Padding = New Thickness(0)
+                Dim SettingName As String = System.IO.Path.GetFileNameWithoutExtension(_file)
+                lbl.Content = SettingName
 
                 ' Only the registry value is trimmed. Names compare case-sensitively, so a profile
                 ' differing only in case is not bolded.
-                If Not String.IsNullOrEmpty(AutoLoadSetting) AndAlso AutoLoadSetting.Trim = _data Then
-                    lst.FontWeight = FontWeights.Bold
+                If Not String.IsNullOrEmpty(AutoLoadSetting) AndAlso AutoLoadSetting.Trim = SettingName Then
+                    lbl.FontWeight = FontWeights.Bold
                 End If
 
-                lstSettings.Items.Add(lst)
+                lstSettings.Items.Add(lbl)
             Next
         End If
     End Sub

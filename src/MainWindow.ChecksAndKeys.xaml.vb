@@ -45,12 +45,12 @@ Partial Public Class MainWindow
     ''' refreshed. A loop over all images does this once per changed box.
     ''' </summary>
     Private Sub chkImage_Checked(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        SetCheckUnckedImages()
+        SetCurrentImage()
         RefreshWatermarks()
     End Sub
 
     Private Sub chkImage_UnChecked(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        SetCheckUnckedImages()
+        SetCurrentImage()
         RefreshWatermarks()
     End Sub
 

@@ -205,19 +205,18 @@ Partial Public Class MainWindow
                 ofd.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
             End If
 
-            Dim LastDirectory As String = ""
-            Dim q As Boolean = True
+            Dim LastImage As String = ""
             ' ShowDialog returns a nullable Boolean, so Cancel and closing the window both skip
             ' the block.
-            If ofd.ShowDialog = q Then
+            If ofd.ShowDialog = True Then
                 For Each img As String In ofd.FileNames
                     AddImageToList(img)
-                    LastDirectory = img
+                    LastImage = img
                 Next
 
                 ' Only the folder of the last picked file is remembered. All files chosen in one
                 ' dialog share one folder.
-                SetRegValue(Registry.CurrentUser, "Software\Landaren\uMark 5", "LastImagesPath", Path.GetDirectoryName(LastDirectory))
+                SetRegValue(Registry.CurrentUser, "Software\Landaren\uMark 5", "LastImagesPath", Path.GetDirectoryName(LastImage))
 
                 ' The first image is selected only when nothing is selected, so an existing
                 ' selection is kept.
@@ -269,7 +268,7 @@ Partial Public Class MainWindow
 
             End If
             If Not bImageAlreadyAdded Then
-                Dim pwi As New pwinner
+                Dim Finder As New InputImageFinder
                 CanvasPreview.Visibility = Windows.Visibility.Visible
                 'create an image + label ListBoxItem for image preview list
                 Dim stf As New StackPanel
@@ -299,15 +298,13 @@ Partial Public Class MainWindow
 
                 lstImages.Items.Add(lsb)
 
-                pwi.inputimagedir = Path.GetDirectoryName(ImgPath)
+                Finder.ImageDirectory = Path.GetDirectoryName(ImgPath)
 
-                Dim item As InputImage = InputImageList.Find(AddressOf pwi.test1)
-
-                ' An InputImage entry is added only when test2 finds none. The new entry gets the
+                ' An InputImage entry is added only when Finder finds none. The new entry gets the
                 ' image's directory and an empty OutputDirectory.
-                If IsNothing(InputImageList.Find(AddressOf pwi.test2)) Then
+                If IsNothing(InputImageList.Find(AddressOf Finder.Matches)) Then
                     Dim tmpInputImage As New InputImage
-                    tmpInputImage.ImageDirectory = pwi.inputimagedir
+                    tmpInputImage.ImageDirectory = Finder.ImageDirectory
                     tmpInputImage.OutputDirectory = ""
                     InputImageList.Add(tmpInputImage)
                     tmpInputImage = Nothing
@@ -351,7 +348,7 @@ Partial Public Class MainWindow
     ''' checked, unchecked, checked with row 2 selected gives 2 - 1 = 1. An unchecked selected row
     ''' is left out of the count, so it gets the position of the next checked row.
     ''' </summary>
-    Private Sub SetCheckUnckedImages()
+    Private Sub SetCurrentImage()
         ' This needs a selected item. The caller exits first when SelectedIndex is -1.
         Dim stf As StackPanel = lstImages.SelectedItem.content
         Dim chk As CheckBox = stf.Children(0)
@@ -387,7 +384,7 @@ Partial Public Class MainWindow
 
             Dim stf As StackPanel = lstImages.SelectedItem.content
 
-            SetCheckUnckedImages()
+            SetCurrentImage()
 
             Dim strImagePath As String = CType(stf.Children(2), Label).Content
 

@@ -38,7 +38,7 @@ Partial Public Class MainWindow
                     If Not File.Exists(ImgPath) Then Throw New FileNotFoundException(Phrases("293") & ImgPath)
                     ' lstImages_SelectionChanged keeps out during the run, so the image is shown here.
                     lstImages.SelectedIndex = i
-                    SetCheckUnckedImages()
+                    SetCurrentImage()
                     imgPreview.Tag = ImgPath
                     MakeFilterImage()
                     RefreshWatermarks()

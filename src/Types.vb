@@ -100,14 +100,10 @@ End Class
 ''' <summary>
 ''' Finds the InputImage entry of one source folder in InputImageList.
 ''' </summary>
-Public Class pwinner
-    Public inputimagedir As String
+Public Class InputImageFinder
+    Public ImageDirectory As String
 
-    Public Function test1(ByVal img As InputImage) As Boolean
-        Return img.ImageDirectory = inputimagedir
-    End Function
-
-    Public Function test2(ByVal img As InputImage) As Boolean
-        Return img.ImageDirectory = inputimagedir
+    Public Function Matches(ByVal img As InputImage) As Boolean
+        Return img.ImageDirectory = ImageDirectory
     End Function
 End Class
