@@ -13,10 +13,9 @@ Partial Public Class MainWindow
     ''' The image itself therefore sits at ImageBorder.Margin + ImageBorder.BorderThickness inside CanvasPreview.
     ''' Keeps one "border" row in lvWatermarks (Tag the PhotoEffects) while there is a border or a shadow.
     ''' </summary>
-    Friend Sub AddEffects(ByVal Effects As PhotoEffects, ByVal Refresh As Boolean)
+    Friend Sub AddEffects(ByVal E As PhotoEffects, ByVal Refresh As Boolean)
         Try
-            PhotoEffect = Effects
-            Dim E As PhotoEffects = Effects
+            PhotoEffect = E
             ImageBorder.BorderThickness = New Thickness(E.LeftBorderThickness, E.TopBorderThickness, E.RightBorderThickness, E.BottomBorderThickness)
             ImageBorder.BorderBrush = BorderBrushOf(E)
             Dim Shadow As Boolean = E.EnableShadow And (E.ShadowSize > 0 Or E.ShadowSpread > 0)

@@ -35,11 +35,11 @@ Public Class ShapeSettings
             lblHorizontalSpacing.Content = Phrases("500")
             lblVerticalSpacing.Content = Phrases("500")
             btnOK.Content = Phrases("99")
-            For i As Integer = 0 To 3
+            For i As Integer = 0 To WatermarkShapeType.Polygon
                 CType(cmbShapeType.Items(i), ComboBoxItem).Content = Phrases(CStr(501 + i))
             Next
             Dim FillIds() As String = {"499", "498", "505", "506", "507"}
-            For i As Integer = 0 To 4
+            For i As Integer = 0 To WatermarkFill.Radial
                 CType(cmbGradientType.Items(i), ComboBoxItem).Content = Phrases(FillIds(i))
             Next
             SetPositionLanguage(gbPosition, rbCustomPosition, lblLeft, lblTop, gbPadding, lblPaddingLeft, lblPaddingTop, lblPaddingRight, lblPaddingBottom)
@@ -75,7 +75,7 @@ Public Class ShapeSettings
     ''' The preset whose radio button is checked in Presets (in WatermarkPosition order), else Custom.
     ''' </summary>
     Friend Shared Function CheckedPosition(ByVal Presets As Panel) As WatermarkPosition
-        For i As Integer = 0 To 8
+        For i As Integer = 0 To WatermarkPosition.BottomRight
             If CType(Presets.Children(i), RadioButton).IsChecked Then Return CType(i, WatermarkPosition)
         Next
         Return WatermarkPosition.Custom

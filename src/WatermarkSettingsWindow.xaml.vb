@@ -36,7 +36,7 @@ Partial Public Class WatermarkSettingsWindow : Inherits Window
             chkBold.Content = Phrases("446") : chkItalic.Content = Phrases("447") : chkUnderline.Content = Phrases("448")
             chkStrikethrough.Content = Phrases("449") : lblColor.Content = Phrases("450") : chkShadow.Content = Phrases("451")
             lblDirection.Content = Phrases("452") : lblEffect.Content = Phrases("453")
-            For i As Integer = 0 To 2
+            For i As Integer = 0 To TextEffect.Emboss
                 CType(cmbTextEffect.Items(i), ComboBoxItem).Content = Phrases(CStr(454 + i))
             Next
             lblThickness.Content = Phrases("457") : lblImageFile.Content = Phrases("458") : btnBrowse.Content = Phrases("54")
@@ -148,7 +148,7 @@ Partial Public Class WatermarkSettingsWindow : Inherits Window
             .AspectRatio = chkAspectRatio.IsChecked
             .Transparency = CInt(sldTransparency.Value)
             .Rotation = CInt(sldRotation.Value)
-            For i As Integer = 0 To 9
+            For i As Integer = 0 To WatermarkPosition.Custom
                 If PositionButtons()(i).IsChecked Then .Position = CType(i, WatermarkPosition)
             Next
             .CustomPositionLeft = CInt(Val(txtLeft.Text))
