@@ -669,19 +669,16 @@ Module General
         Dim Outvalue As String = ""
         Try
             Dim idx As Integer = 0
-            Dim Decoder As New System.Text.UTF8Encoding
             ' Walks the bytes in 8-byte steps. Callers here always pass the 8 bytes of one UInt64,
             ' so the loop runs once. A length that is not a multiple of 8 makes ToUInt32 throw,
             ' which gives "".
             While idx < Fraction.Length
                 Dim uiDenominator As UInt32 = BitConverter.ToUInt32(Fraction, idx)
-                Dim iDenominator As Int32 = BitConverter.ToInt32(Fraction, idx)
                 Dim uiNumerator As UInt32 = BitConverter.ToUInt32(Fraction, idx + 4)
-                Dim iNumerator As Int32 = BitConverter.ToInt32(Fraction, idx + 4)
                 If formatMode = FormatInstr.FRACTION Then
                     ' The first four bytes are passed first; UFraction decides how the pair is
                     ' printed.
-                    Dim Ufrac As New UFraction(CType(uiDenominator, UInt32), CType(uiNumerator, UInt32))
+                    Dim Ufrac As New UFraction(uiDenominator, uiNumerator)
                     Outvalue = Outvalue + Ufrac.ToString
                 Else
                     Dim ratio As Double
@@ -689,7 +686,7 @@ Module General
                     If uiNumerator = 0 Then '0 / 0 happens also
                         ratio = 0
                     Else
-                        ratio = CDbl(uiDenominator) / CDbl(uiNumerator)
+                        ratio = uiDenominator / uiNumerator
                     End If
                     ' Prints at least one and at most five decimals: 0.005 gives "0.005", and 2
                     ' gives "2.0".

@@ -230,12 +230,12 @@ Partial Public Class MainWindow
     Private Sub SetHeightAndWidth()
         If (imgPreview.Source.Width > System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width) _
            Or (imgPreview.Source.Height > System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height) Then
-            If (CDbl(imgPreview.Source.Width) / CDbl(imgPreview.Source.Height)) > (CDbl(System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width) / CDbl(System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height)) Then
+            If (imgPreview.Source.Width / imgPreview.Source.Height) > (System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width / System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height) Then
                 Viewbox1.Width = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width
-                Viewbox1.Height = Viewbox1.Width * CDbl(imgPreview.Source.Height) / CDbl(imgPreview.Source.Width)
+                Viewbox1.Height = Viewbox1.Width * imgPreview.Source.Height / imgPreview.Source.Width
             Else
                 Viewbox1.Height = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height
-                Viewbox1.Width = Viewbox1.Height * CDbl(imgPreview.Source.Width) / CDbl(imgPreview.Source.Height)
+                Viewbox1.Width = Viewbox1.Height * imgPreview.Source.Width / imgPreview.Source.Height
             End If
             Viewbox1.Stretch = Stretch.Fill
         Else
