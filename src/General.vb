@@ -538,8 +538,8 @@ Module General
             Select Case ImageExtension
                 Case ".jpg", ".jpeg"
 
-                    Using ImageFile2 As New FileStream(ImageName, FileMode.Open, FileAccess.Read, FileShare.Read)
-                        Dim ImageDecode As BitmapDecoder = BitmapDecoder.Create(ImageFile2, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.None)
+                    Using ImageFile As New FileStream(ImageName, FileMode.Open, FileAccess.Read, FileShare.Read)
+                        Dim ImageDecode As BitmapDecoder = BitmapDecoder.Create(ImageFile, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.None)
 
                         Dim ImageFrame As BitmapFrame = CType(ImageDecode.Frames(0).Clone, BitmapFrame)
                         Dim ExifData As BitmapMetadata = CType(ImageFrame.Metadata, BitmapMetadata)
@@ -717,8 +717,8 @@ Module General
             Case Else
                 Return ""
         End Select
-        Using ImageFile2 As New FileStream(ImageName, FileMode.Open, FileAccess.Read, FileShare.Read)
-            Dim ImageDecode As BitmapDecoder = BitmapDecoder.Create(ImageFile2, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.None)
+        Using ImageFile As New FileStream(ImageName, FileMode.Open, FileAccess.Read, FileShare.Read)
+            Dim ImageDecode As BitmapDecoder = BitmapDecoder.Create(ImageFile, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.None)
             Dim ImageFrame As BitmapFrame = CType(ImageDecode.Frames(0).Clone, BitmapFrame)
             Dim ImageMetadata As BitmapMetadata = CType(ImageFrame.Metadata, BitmapMetadata)
             ' The tag name goes into the query exactly as given, spaces included. Spaces are removed
@@ -737,7 +737,7 @@ Module General
                     IPTCOut = IPTCOut + item.ToString + " "
                 Next
             ElseIf cleanTag = "DateSent" Or cleanTag = "ReleaseDate" Or cleanTag = "ExpirationDate" Or cleanTag = "ReferenceDate" Or cleanTag = "DateCreated" Or cleanTag = "DigitalCreationDate" Then
-                Dim _DateSent As String = Result.ToString
+                Dim DateText As String = Result.ToString
                 If Not String.IsNullOrEmpty(DateFormat.Trim) Then
                     ' IPTC dates are eight digits, YYYYMMDD. The raw text is returned when the length
                     ' differs, when DateFormat is empty, or when TryParse rejects the value.
@@ -750,11 +750,11 @@ Module General
                         ' The pieces are rebuilt as YYYY-MM-DD so TryParse can read them. An
                         ' impossible date such as month 13 fails the parse instead of throwing.
                         If DateTime.TryParse(_Year + "-" + _Month + "-" + _Day, dateTaken) Then
-                            _DateSent = dateTaken.ToString(DateFormat, System.Globalization.CultureInfo.GetCultureInfo(General.LangCulture).DateTimeFormat)
+                            DateText = dateTaken.ToString(DateFormat, System.Globalization.CultureInfo.GetCultureInfo(General.LangCulture).DateTimeFormat)
                         End If
                     End If
                 End If
-                IPTCOut = _DateSent
+                IPTCOut = DateText
             Else
                 IPTCOut = Result.ToString
             End If
@@ -1409,8 +1409,8 @@ Module General
     Public Sub ReadLanguage()
         Try
             Dim doc As System.Xml.XmlDocument
-            Dim nodes As System.Xml.XmlNode
-            Dim xRootElement As Xml.XmlElement
+            Dim PhrasesNode As System.Xml.XmlNode
+            Dim PhraseElement As Xml.XmlElement
             ' An empty or missing registry value falls back to "en" below.
             Lang = Main.GetRegValue(Microsoft.Win32.Registry.CurrentUser, "Software\Landaren\uMark 5", "Lang")
             Main.CheckLicense()
@@ -1431,19 +1431,19 @@ Module General
             doc.Load(LangFile)
             ' If this element is missing, the loop below throws and the outer Catch sets Lang to
             ' "en".
-            nodes = doc.SelectSingleNode("LanguagePhrases/Phrases")
+            PhrasesNode = doc.SelectSingleNode("LanguagePhrases/Phrases")
             ' The loop variable is typed XmlElement, so a comment or other non-element child makes
             ' the cast throw. The outer Catch handles that, which ends loading.
-            For Each xRootElement In nodes.ChildNodes
+            For Each PhraseElement In PhrasesNode.ChildNodes
                 Try
                     ' A repeated id or a missing id attribute throws here. The first entry is
                     ' kept, Lang is set to "en", and the loop goes on with the next child.
-                    Phrases.Add(xRootElement.Attributes("id").Value, xRootElement.InnerText.Trim)
+                    Phrases.Add(PhraseElement.Attributes("id").Value, PhraseElement.InnerText.Trim)
                 Catch ex As Exception
                     Lang = "en"
                 End Try
             Next
-            nodes = Nothing
+            PhrasesNode = Nothing
             doc = Nothing
         Catch ex As Exception
             Lang = "en"

@@ -141,8 +141,8 @@ Partial Public Class MainWindow
         ' The timer is stopped before the check, so the check runs once per start. The check can
         ' open a modal dialog, and while that dialog is open the dispatcher keeps running a live
         ' timer.
-        Dim newTimer As System.Windows.Threading.DispatcherTimer = DirectCast(Sender, System.Windows.Threading.DispatcherTimer)
-        newTimer.Stop()
+        Dim VersionTimer As System.Windows.Threading.DispatcherTimer = DirectCast(Sender, System.Windows.Threading.DispatcherTimer)
+        VersionTimer.Stop()
         LatestVersionCheck()
     End Sub
 
@@ -157,8 +157,8 @@ Partial Public Class MainWindow
             ' Next(1, 100) returns 1 to 99, so 33 of the 99 values pass. The check runs about one
             ' time in three.
             If rnd.Next(1, 100) <= 33 Then
-                Dim u As New Landaren.CheckUpdates
-                LastVersion = u.GetLatestVersion("uMark Professional")
+                Dim CheckUpdate As New Landaren.CheckUpdates
+                LastVersion = CheckUpdate.GetLatestVersion("uMark Professional")
                 ' Any release newer than 5.8 is treated as an update.
                 If GetVersionValue(LastVersion) > GetVersionValue("5.8") Then
 

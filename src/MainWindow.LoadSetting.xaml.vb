@@ -24,7 +24,7 @@ Partial Public Class MainWindow
 
     Private Sub LoadSetting(ByVal Setting As String)
         If SaveLastWatermark Then SaveLastWatermark = False
-        Dim AlignOld As Boolean
+        Dim OldLayout As Boolean
         Dim RemoveList As New List(Of System.Windows.Controls.ListViewItem)
         For n As Integer = 0 To lvWatermarks.Items.Count - 1
             Dim item As System.Windows.Controls.ListViewItem = lvWatermarks.Items(n)
@@ -57,10 +57,10 @@ Partial Public Class MainWindow
         ' XPath names are case-sensitive, and the spelling of the root element is what tells the
         ' formats apart. "Watermarklist" marks the current layout and "WatermarkList" the old one.
         Dim xNodeWatermarks As XmlNode = xml.SelectSingleNode("Watermarklist")
-        AlignOld = False
+        OldLayout = False
         If IsNothing(xNodeWatermarks) Then
             xNodeWatermarks = xml.SelectSingleNode("WatermarkList")
-            If Not IsNothing(xNodeWatermarks) Then AlignOld = True
+            If Not IsNothing(xNodeWatermarks) Then OldLayout = True
         End If
 
         Dim xNodeList As XmlNodeList = xNodeWatermarks.ChildNodes
@@ -70,7 +70,7 @@ Partial Public Class MainWindow
                 ' The watermark type is read by attribute position, not by name. Old files carry
                 ' it in the first attribute and new files in the second, so attribute order in the
                 ' file must not change.
-                If AlignOld Then
+                If OldLayout Then
                     typeValue = xNode.Attributes(0).Value
                 Else
                     typeValue = xNode.Attributes(1).Value
@@ -88,7 +88,7 @@ Partial Public Class MainWindow
                     Select Case xEle.Name
                         Case "Text"
                             newWatermark.Text = xEle.ChildNodes(0).Value
-                            If AlignOld Then
+                            If OldLayout Then
                                 ' Old files stored " #" in the text as "&hash;".
                                 newWatermark.Text = newWatermark.Text.Replace("&hash;", " #")
                             End If
@@ -159,7 +159,7 @@ Partial Public Class MainWindow
                             End If
 
                         Case "Transparency"
-                            If AlignOld Then
+                            If OldLayout Then
                                 ' The old format stores opacity as a fraction, and it is turned
                                 ' into a transparency percent. For example, 0.8 becomes 100 - 80 =
                                 ' 20.
@@ -396,12 +396,12 @@ Partial Public Class MainWindow
                                 ' are swapped. This only works because ShadowColor comes before
                                 ' the size elements in the file. Any other color text keeps the
                                 ' flag left over from the watermark list.
-                                AlignOld = False
+                                OldLayout = False
                             Else
                                 Dim u As String() = colorText.Split(" "c)
                                 If u.Count <> 3 Then
                                     If u.Count = 5 Then
-                                        AlignOld = True
+                                        OldLayout = True
                                         Dim R As Double = CDbl(u(1))
                                         Dim G As Double = CDbl(u(2))
                                         Dim B As Double = CDbl(u(3))
@@ -418,13 +418,13 @@ Partial Public Class MainWindow
                         Case "ShadowSize"
                             ' Old-layout files store size and spread under each other's names, so
                             ' the two values are crossed back here and in the ShadowSpread case.
-                            If AlignOld Then
+                            If OldLayout Then
                                 PhotoEffect.ShadowSpread = CInt(e.ChildNodes(0).Value)
                             Else
                                 PhotoEffect.ShadowSize = CInt(e.ChildNodes(0).Value)
                             End If
                         Case "ShadowSpread"
-                            If AlignOld Then
+                            If OldLayout Then
                                 PhotoEffect.ShadowSize = CInt(e.ChildNodes(0).Value)
                             Else
                                 PhotoEffect.ShadowSpread = CInt(e.ChildNodes(0).Value)

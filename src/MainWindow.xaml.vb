@@ -239,8 +239,8 @@ Partial Public Class MainWindow
             End If
 
             ' Only an empty value schedules the check; any stored value turns it off.
-            Dim ac As String = GetRegValue(Registry.CurrentUser, "Software\Landaren\uMark 5", "AutoCheckLatestVersion")
-            If ac = "" Then
+            Dim AutoCheck As String = GetRegValue(Registry.CurrentUser, "Software\Landaren\uMark 5", "AutoCheckLatestVersion")
+            If AutoCheck = "" Then
                 Dim VersionTimer As New System.Windows.Threading.DispatcherTimer
                 ' A DispatcherTimer keeps firing at this interval until it is stopped, so the
                 ' first tick comes 30 seconds after load and repeats every 30 seconds while it
